@@ -32,6 +32,9 @@ Public Class Form1
         Dim lngCount    As Long
         Dim strUrl      As String
         Dim strHtml     As String
+        Dim objStreamReader     As StreamReader
+        Dim objStreamWriter     As StreamWriter
+        Dim objStream           As Stream
 
         '///入力値チェック
         If Len(txtUrl.Text) <= 7 Then
@@ -55,9 +58,6 @@ Public Class Form1
             Dim strLine             As String
             Dim strAfiUrlSub        As String
             Dim strPath             As String
-            Dim objStreamReader     As StreamReader
-            Dim objStreamWriter     As StreamWriter
-            Dim objStream           As Stream
             Dim objWebClient        As System.Net.WebClient
 
             strUrl = Me.txtUrl.Text
@@ -127,10 +127,14 @@ Public Class Form1
 
                     '///リンクURL抽出
                     intPos = strLine.IndexOf("""", intFoundStr)
+                    ' A space before the double quote ends an unquoted URL, as in href=URL target="_blank".
+                    If strLine.IndexOf(" ", intFoundStr) > 0 And strLine.IndexOf(" ", intFoundStr) < intPos Then
+                        intPos = strLine.IndexOf(" ", intFoundStr)
+                    End If
                     If intPos > 0 Then
                         If Not strLine.IndexOf("'", intFoundStr) = -1 Then
                             If intPos < strLine.IndexOf("'", intFoundStr) Then
-                                strAfiUrlSub = strLine.Substring(intFoundStr, strLine.IndexOf("""", intFoundStr) - intFoundStr)
+                                strAfiUrlSub = strLine.Substring(intFoundStr, intPos - intFoundStr)
                             Else
                                 If Not strLine.IndexOf(" ", intFoundStr) = -1 Then
                                     strAfiUrlSub = strLine.Substring(intFoundStr, strLine.IndexOf("""", intFoundStr) - intFoundStr)
@@ -144,7 +148,7 @@ Public Class Form1
                                 End If
                             End If
                         Else
-                            strAfiUrlSub = strLine.Substring(intFoundStr, strLine.IndexOf("""", intFoundStr) - intFoundStr)
+                            strAfiUrlSub = strLine.Substring(intFoundStr, intPos - intFoundStr)
                         End If
                     Else
                         intPos = strLine.IndexOf("'", intFoundStr)
@@ -244,6 +248,9 @@ Public Class Form1
             Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
         Catch
+            If Not objStream Is Nothing Then objStream.Close()
+            If Not objStreamReader Is Nothing Then objStreamReader.Close()
+            If Not objStreamWriter Is Nothing Then objStreamWriter.Close()
             MessageBox.Show("入力したURLのページを開けませんでした!", "注意", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
@@ -292,15 +299,17 @@ Public Class Form1
 
     '///最新日記 を確認
     Private Sub CheckPetitPetitDiary()
-        ' Any failure here is swallowed, and the label keeps its previous text.
+        Dim objStream           As Stream
+        Dim objStreamReader     As StreamReader
+
+        ' Any failure here, such as a feed with fewer than two titles, is swallowed after the
+        ' stream and reader are closed, and the label keeps its previous text.
         Try
             Dim intFoundStart        As Integer
             Dim intFoundEnd          As Integer
             Dim intPos              As Integer = 0
             Dim strLine             As String
-            Dim objStream           As Stream
             Dim objWebClient        As System.Net.WebClient
-            Dim objStreamReader     As StreamReader
 
             '///web からhtmlを取得
             objWebClient = New System.Net.WebClient()
@@ -336,6 +345,8 @@ Public Class Form1
             objStream.Close()
             objStreamReader.Close()
         Catch
+            If Not objStream Is Nothing Then objStream.Close()
+            If Not objStreamReader Is Nothing Then objStreamReader.Close()
         End Try
     End Sub
 

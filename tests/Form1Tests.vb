@@ -167,6 +167,7 @@ Public Class Form1Tests
     <InlineData("""", "")>
     <InlineData("'", "")>
     <InlineData("", " target=_blank")>
+    <InlineData("", " target=""_blank""")>
     Public Sub EachHrefFormIsFoundAndChecked(ByVal strQuote As String, ByVal strAfter As String)
         WritePage("forms.example/index.html", _
                   "<html><body><a href=" & strQuote & LIVE1 & strQuote & strAfter & ">紅茶</a> " & _
