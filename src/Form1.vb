@@ -23,12 +23,11 @@ Public Class Form1
 
 #Region "--- Process 処理 ---"
     Private Sub butCheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butCheck.Click
-        Dim WHERECHK As Boolean = True
         Dim intFoundStr As Integer
         Dim intPos      As Integer
         Dim intLink     As Integer
         Dim intLinkOut  As Integer
-        Dim intLinkOutCnt As Integer
+        Dim intSearchFrom As Integer
         Dim lngCount    As Long
         Dim strUrl      As String
         Dim strHtml     As String
@@ -97,22 +96,22 @@ Public Class Form1
                 lngCount = lngCount + 1
 
                 '//リンク を検索
-                intLinkOutCnt = 0
+                intSearchFrom = 0
                 Do
                     ' The forms are tried in order: double-quoted, single-quoted, unquoted. A
                     ' match counts only when IndexOf returns more than 0.
-                    intFoundStr = strLine.IndexOf("href=""http://pt.afl.rakuten.co.jp/c/", intLinkOutCnt)
+                    intFoundStr = strLine.IndexOf("href=""http://pt.afl.rakuten.co.jp/c/", intSearchFrom)
                     If intFoundStr > 0 Then
                         ' Skipping 6 characters (href=") lands on the first character of the URL.
                         ' The unquoted form skips 5 (href=).
                         intFoundStr = intFoundStr + 6
                     Else
-                        intFoundStr = strLine.IndexOf("href='http://pt.afl.rakuten.co.jp/c/", intLinkOutCnt)
+                        intFoundStr = strLine.IndexOf("href='http://pt.afl.rakuten.co.jp/c/", intSearchFrom)
                         If intFoundStr > 0 Then
                             intFoundStr = intFoundStr + 6
 
                         Else
-                            intFoundStr = strLine.IndexOf("href=http://pt.afl.rakuten.co.jp/c/", intLinkOutCnt)
+                            intFoundStr = strLine.IndexOf("href=http://pt.afl.rakuten.co.jp/c/", intSearchFrom)
                             If intFoundStr > 0 Then
                                 intFoundStr = intFoundStr + 5
                             Else
@@ -122,7 +121,7 @@ Public Class Form1
                     End If
                     ' The next search starts one past this URL's start, so the same href is not
                     ' found twice.
-                    intLinkOutCnt = intFoundStr + 1
+                    intSearchFrom = intFoundStr + 1
                     intLink = intLink + 1
 
                     '///リンクURL抽出
@@ -178,11 +177,11 @@ Public Class Form1
                     End If
 
                     '///リンク切れをチェック
-                    If CheckLinkOut(strAfiUrlSub) = WHERECHK Then
+                    If CheckLinkOut(strAfiUrlSub) Then
                         intLinkOut = intLinkOut + 1
                         ' The marker is inserted right after the first ">" following the URL,
                         ' which is the end of the opening anchor tag. The insertion point is past
-                        ' intLinkOutCnt, and the marker holds no href, so the next search still
+                        ' intSearchFrom, and the marker holds no href, so the next search still
                         ' finds every later link.
                         strLine = strLine.Substring(0, strLine.IndexOf(">", intFoundStr) + 1) _
                                 & "<font color=""white"" style=""BACKGROUND-COLOR: red; font-size:X-Small;"">" _
