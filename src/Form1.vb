@@ -304,7 +304,7 @@ Public Class Form1
         ' Any failure here, such as a feed with fewer than two titles, is swallowed after the
         ' stream and reader are closed, and the label keeps its previous text.
         Try
-            Dim intFoundStart        As Integer
+            Dim intTitleCount        As Integer
             Dim intFoundEnd          As Integer
             Dim intPos              As Integer = 0
             Dim strLine             As String
@@ -322,10 +322,10 @@ Public Class Form1
                 intPos = strLine.IndexOf("<title>", intPos)
                 intFoundEnd = strLine.IndexOf("</title>", intPos)
                 If Not intPos <= 0 Then
-                    intFoundStart = intFoundStart + 1
+                    intTitleCount = intTitleCount + 1
                     intPos = intPos + 1
                     ' The first <title> is skipped, and the text of the second one is shown.
-                    If intFoundStart >= 2 Then
+                    If intTitleCount >= 2 Then
                         Application.DoEvents()
                         ' intPos was already moved forward by 1, so adding 6 skips the 7
                         ' characters of "<title>". For a tag at 100, the text starts at 107 and
@@ -338,8 +338,6 @@ Public Class Form1
                     Exit Do
                 End If
             Loop
-
-            strLine = CStr(objStreamReader.Read())
 
             objStream.Close()
             objStreamReader.Close()
