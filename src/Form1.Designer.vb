@@ -78,7 +78,7 @@ Partial Class Form1
         'cmbEncod
         '
         Me.cmbEncod.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbEncod.Items.AddRange(New Object() {"euc-jp", "shift-jis", "etf-8", "iso-2022-jp"})
+        Me.cmbEncod.Items.AddRange(New Object() {"euc-jp", "shift-jis", "utf-8", "iso-2022-jp"})
         Me.cmbEncod.Location = New System.Drawing.Point(379, 16)
         Me.cmbEncod.Name = "cmbEncod"
         Me.cmbEncod.Size = New System.Drawing.Size(88, 20)

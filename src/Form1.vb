@@ -212,7 +212,7 @@ Public Class Form1
             End While
 
             ' The copy is written in the same encoding used for reading. Any other item, such as
-            ' "etf-8", falls to the default StreamWriter, which writes UTF-8.
+            ' "utf-8", falls to the default StreamWriter, which writes UTF-8.
             Select Case cmbEncod.SelectedItem
                 Case "shift-jis"
                     objStreamWriter = New StreamWriter(strPath, False, System.Text.Encoding.GetEncoding("shift-jis"))

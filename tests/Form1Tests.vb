@@ -153,7 +153,7 @@ Public Class Form1Tests
     <Theory>
     <InlineData("shift-jis", "shift-jis")>
     <InlineData("iso-2022-jp", "iso-2022-jp")>
-    <InlineData("etf-8", "utf-8")>
+    <InlineData("utf-8", "utf-8")>
     Public Sub EachEncodingReadsThePageAndWritesTempHtmlInIt(ByVal strItem As String, ByVal strEncoding As String)
         Dim strPage As String = "<html><body><p>日本語のページ</p><a href=""" & LIVE1 & """>紅茶</a></body></html>"
         WritePage("enc.example/" & strItem & ".html", strPage, strEncoding)
