@@ -211,8 +211,8 @@ Public Class Form1
                 strHtml = strHtml & strLine & vbNewLine
             End While
 
-            ' The copy is written in the same encoding used for reading. Any other item, such as
-            ' "utf-8", falls to the default StreamWriter, which writes UTF-8.
+            ' The copy is written in the same encoding used for reading. The "utf-8" item falls to
+            ' the default StreamWriter, which writes UTF-8.
             Select Case cmbEncod.SelectedItem
                 Case "shift-jis"
                     objStreamWriter = New StreamWriter(strPath, False, System.Text.Encoding.GetEncoding("shift-jis"))
